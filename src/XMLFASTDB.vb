@@ -14,15 +14,15 @@ Public Class XMLFASTDB
 
         ' The address element has to come before DAT_EMAILISSTOP inside the record; if the stop
         ' element comes first, the record is never matched.
-        For Each oChildren As XmlNode In oNodesLst
+        For Each oRecord As XmlNode In oNodesLst
             Dim bIsOk As Boolean = False
-            For Each oNode As XmlNode In oChildren.ChildNodes
+            For Each oNode As XmlNode In oRecord.ChildNodes
                 If oNode.Name.Equals("DAT_EMAIL") AndAlso oNode.InnerText.Equals(_sEmail) Then bIsOk = True
                 If bIsOk And oNode.Name.Equals("DAT_EMAILISSTOP") Then
                     bIsOk = False
                     ' Returning right after the removal keeps the loop from going on over a node
                     ' list that has just changed.
-                    oChildren.ParentNode.RemoveChild(oChildren)
+                    oRecord.ParentNode.RemoveChild(oRecord)
                     bReturn = True
                     oXmlDoc.Save(_sPath & "/FAST_DB/DATAS.XML")
                     Return bReturn
@@ -42,13 +42,13 @@ Public Class XMLFASTDB
         oXmlDoc.Load(_sPath & "/FAST_DB/DATAS.XML")
         Dim oNodesLst As XmlNodeList = oXmlDoc.GetElementsByTagName("RECORD")
 
-        For Each oChildren As XmlNode In oNodesLst
+        For Each oRecord As XmlNode In oNodesLst
             Dim bIsOk As Boolean = False
-            For Each oNode As XmlNode In oChildren.ChildNodes
+            For Each oNode As XmlNode In oRecord.ChildNodes
                 If oNode.Name.Equals("DAT_GSM") AndAlso oNode.InnerText.Equals(_sGSM) Then bIsOk = True
                 If bIsOk And oNode.Name.Equals("DAT_SMSISSTOP") Then
                     bIsOk = False
-                    oChildren.ParentNode.RemoveChild(oChildren)
+                    oRecord.ParentNode.RemoveChild(oRecord)
                     bReturn = True
                     oXmlDoc.Save(_sPath & "/FAST_DB/DATAS.XML")
                     Return bReturn
@@ -70,13 +70,13 @@ Public Class XMLFASTDB
         oXmlDoc.Load(_sPath & "/FAST_DB/DATAS.XML")
         Dim oNodesLst As XmlNodeList = oXmlDoc.GetElementsByTagName("RECORD")
 
-        For Each oChildren As XmlNode In oNodesLst
+        For Each oRecord As XmlNode In oNodesLst
             Dim bIsOk As Boolean = False
-            For Each oNode As XmlNode In oChildren.ChildNodes
+            For Each oNode As XmlNode In oRecord.ChildNodes
                 If oNode.Name.Equals("DAT_FAX") AndAlso oNode.InnerText.Equals(_sFax) Then bIsOk = True
                 If bIsOk And oNode.Name.Equals("DAT_FAXISSTOP") Then
                     bIsOk = False
-                    oChildren.ParentNode.RemoveChild(oChildren)
+                    oRecord.ParentNode.RemoveChild(oRecord)
                     bReturn = True
                     oXmlDoc.Save(_sPath & "/FAST_DB/DATAS.XML")
                     Return bReturn
@@ -96,9 +96,9 @@ Public Class XMLFASTDB
         oXmlDoc.Load(_sPath & "/FAST_DB/DATAS.XML")
         Dim oNodesLst As XmlNodeList = oXmlDoc.GetElementsByTagName("RECORD")
 
-        For Each oChildren As XmlNode In oNodesLst
+        For Each oRecord As XmlNode In oNodesLst
             Dim bIsOk As Boolean = False
-            For Each oNode As XmlNode In oChildren.ChildNodes
+            For Each oNode As XmlNode In oRecord.ChildNodes
                 If oNode.Name.Equals("DAT_EMAIL") AndAlso oNode.InnerText.Equals(_sEmail) Then bIsOk = True
                 If bIsOk And oNode.Name.Equals("DAT_EMAILISSTOP") Then
                     bIsOk = False
@@ -124,9 +124,9 @@ Public Class XMLFASTDB
         oXmlDoc.Load(_sPath & "/FAST_DB/DATAS.XML")
         Dim oNodesLst As XmlNodeList = oXmlDoc.GetElementsByTagName("RECORD")
 
-        For Each oChildren As XmlNode In oNodesLst
+        For Each oRecord As XmlNode In oNodesLst
             Dim bIsOk As Boolean = False
-            For Each oNode As XmlNode In oChildren.ChildNodes
+            For Each oNode As XmlNode In oRecord.ChildNodes
                 If oNode.Name.Equals("DAT_GSM") AndAlso oNode.InnerText.Equals(_sGSM) Then bIsOk = True
                 If bIsOk And oNode.Name.Equals("DAT_SMSISSTOP") Then
                     bIsOk = False
@@ -150,9 +150,9 @@ Public Class XMLFASTDB
         oXmlDoc.Load(_sPath & "/FAST_DB/DATAS.XML")
         Dim oNodesLst As XmlNodeList = oXmlDoc.GetElementsByTagName("RECORD")
 
-        For Each oChildren As XmlNode In oNodesLst
+        For Each oRecord As XmlNode In oNodesLst
             Dim bIsOk As Boolean = False
-            For Each oNode As XmlNode In oChildren.ChildNodes
+            For Each oNode As XmlNode In oRecord.ChildNodes
                 If oNode.Name.Equals("DAT_FAX") AndAlso oNode.InnerText.Equals(_sFax) Then bIsOk = True
                 If bIsOk And oNode.Name.Equals("DAT_FAXISSTOP") Then
                     bIsOk = False
@@ -221,9 +221,9 @@ Public Class XMLFASTDB
         oXmlDoc.Load(_sPath & "/XML/TRANSLATIONS_" & _sLang & ".XML")
         Dim oNodesLst As XmlNodeList = oXmlDoc.GetElementsByTagName("RECORD")
 
-        For Each oChildren As XmlNode In oNodesLst
+        For Each oRecord As XmlNode In oNodesLst
             Dim bIsOk As Boolean = False
-            For Each oNode As XmlNode In oChildren.ChildNodes
+            For Each oNode As XmlNode In oRecord.ChildNodes
                 ' The index is compared as text, so an element holding "07" does not match 7.
                 ' TRA_INDEX also has to come before TRA_TEXTE inside the record.
                 If oNode.Name.Equals("TRA_INDEX") AndAlso oNode.InnerText.Equals(CStr(_iIndex)) Then bIsOk = True
